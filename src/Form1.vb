@@ -1,0 +1,499 @@
+Imports System.Windows.Forms
+Imports System.Drawing
+Imports System.Runtime.InteropServices
+Imports OWCommon
+
+
+Public Class Form1
+
+    '認証キー
+    Private Const KEY_VALUE As String = "Enter_Key121z"
+    Private Const IS_SIYOU As Boolean = True
+
+    'タイトル表示に使う文字列
+    Private PRODUCT_NAME As String = Application.ProductName
+    Private ME_TEXT As String = PRODUCT_NAME & " [ {0}/{1} ]"
+
+    Private maxCount As Int64 = 0
+    Private currentIndex As Long = -1
+    Private keywordList As ArrayList
+    Private pastKeywordList As New ArrayList
+    Private readerUrl As String = ""
+    Private isStart As Boolean = True
+
+    Private pastUrl As String = ""
+
+    Private targetKeyword As String = ""
+    Private searchCount As Integer = 0
+
+
+    <DllImport("User32.dll")> _
+    Private Shared Function PrintWindow(hwnd As IntPtr, hDC As IntPtr, nFlags As Integer) As Boolean
+    End Function
+
+    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+        OnOff(True)
+    End Sub
+
+    Private Sub Button2_Click_1(sender As Object, e As EventArgs) Handles Button2.Click
+        OnOff(False)
+    End Sub
+
+    Private Sub Form1_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+        Panel1.Height = Me.Height - 65
+    End Sub
+
+
+    Private Sub ReadUserInfo()
+        pastKeywordList = New ArrayList
+        FileUtil.ReadFile(keywordList, "KeywordList.txt")
+    End Sub
+
+    Private Sub WriteUserInfo(Optional isWriteUserList As Boolean = False)
+
+        Try
+            Dim tmpFilePath As String = ""
+            Dim writeText As String = ""
+            Dim line2 As String = ""
+
+            'CSV出力
+            If Not pastKeywordList Is Nothing AndAlso pastKeywordList.Count > 0 Then
+                For Each line In pastKeywordList
+                    line2 = CType(line, String)
+                    writeText += line2 + vbCrLf
+                Next
+                ' The trim drops the final line break. Because of that, an append must start
+                ' with vbCrLf to begin a new line.
+                writeText = writeText.Trim
+            Else
+                ' Nothing pending means no write, so the file is never created with only a
+                ' header.
+                Exit Sub
+            End If
+            tmpFilePath = ""
+
+            tmpFilePath = Application.StartupPath + "\result.csv"
+
+            If System.IO.File.Exists(tmpFilePath) = False Then
+                ' The header is written only when the file is first created; later runs append
+                ' rows under it.
+                writeText = "備考,検索ワード,チェックワード,順位,取得時間" + vbCrLf + writeText
+                System.IO.File.WriteAllText(tmpFilePath, writeText, MainClass.TEXT_ENCODING)
+            Else
+                writeText = vbCrLf + writeText
+                System.IO.File.AppendAllText(tmpFilePath, writeText, MainClass.TEXT_ENCODING)
+            End If
+            ' Clear only after a successful write. If the write throws, the rows stay and are
+            ' retried on the next call.
+            pastKeywordList.Clear()
+
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+
+    End Sub
+
+
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Try
+            MainClass.Initialize(Me, Form2, My.Resources.ReadMe, My.Settings)
+
+            If NinsyouUtil.InitNinsyou(KEY_VALUE, True, 75264) = False Then
+                Exit Sub
+            End If
+            MainUtil.GetCommandLineArgs(My.Application.CommandLineArgs)
+
+            'タイトルに付け加える
+            ME_TEXT = Text + " [ {0}/{1} ]"
+
+            OnOff(False)
+
+            'デバッグ用
+            Button1.Text = "実行/再開"
+            Button2.Text = "一時中止"
+
+            ' Script error dialogs would block the unattended loop.
+            WebBrowser1.ScriptErrorsSuppressed = True
+
+
+            My.Settings.DebugMode = True
+
+
+            WindowState = FormWindowState.Maximized
+            Me.Height = Me.Height + 50
+
+            'WebBrowserのバージョン指定
+            SystemUtil.SetReg(11000)
+
+            ReadUserInfo()
+
+            If MainUtil.IsAutoKidou = True Then
+                OnOff(True)
+            End If
+
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+    Private Sub Form1_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        Button1.Focus()
+    End Sub
+
+    Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+
+        Try
+            WriteUserInfo()
+
+            My.Settings.Save()
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+    Private Sub OnOff(flg As Boolean)
+        Try
+            If flg Then
+                ' The timers are changed before DoProcess, which starts navigation.
+                Timer_AJAXReadSleep.Enabled = False
+                Button1.Enabled = False
+                Button2.Enabled = True
+                DoProcess()
+            Else
+                Timer_AJAXReadSleep.Enabled = False
+                Button1.Enabled = True
+                Button2.Enabled = False
+                Timer1.Enabled = False
+                Timer2.Enabled = False
+            End If
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+
+    Private Sub DoProcess()
+        Timer1.Interval = My.Settings.DocumentReadTimeoutTimer
+        Timer2.Interval = My.Settings.DocumentReadTimer
+        Timer_AJAXReadSleep.Interval = My.Settings.AJAXReadSleepTimer
+        Timer_AJAXReadSleep.Enabled = False
+
+
+        ReadUserInfo()
+
+        currentIndex = -1
+        isStart = True
+
+        DoNext2()
+    End Sub
+
+    Private Sub DoNext2()
+        Try
+            ' Stops the loop from restarting after OFF.
+            If Button1.Enabled = True Then Exit Sub
+
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+            Application.DoEvents()
+
+            readerUrl = "https://www.google.co.jp/maps?t=m&q=&output=classic&dg=ntvo"
+            currentIndex = 0
+            DoUrl(readerUrl)
+
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        Finally
+        End Try
+    End Sub
+
+    Private Sub DoNext3()
+        Dim document As mshtml.HTMLDocument = Nothing
+        Dim currentForm As mshtml.HTMLFormElement = Nothing
+        Dim tmpELM As mshtml.IHTMLElementCollection = Nothing
+        Dim find_MESSAGE As String = "このページは表示できません"
+
+        Try
+            If Button1.Enabled = True Then Exit Sub
+
+            document = CType(WebBrowser1.Document.DomDocument, mshtml.HTMLDocument)
+
+            Application.DoEvents()
+
+            Dim tmpUrl As String = document.url
+
+            ' If the page loaded with an empty body, load the same URL again and parse once
+            ' more.
+            If document.body Is Nothing OrElse String.IsNullOrEmpty(document.body.innerHTML) Then
+                DoUrl(tmpUrl)
+                Exit Sub
+            End If
+
+            Dim bodyText As String = ""
+            If Not document.body Is Nothing Then
+                bodyText = document.body.innerText
+            End If
+
+            ' Pending rows are written to disk on each pass, so results already found survive
+            ' an abort.
+            WriteUserInfo()
+
+            Application.DoEvents()
+
+            DebugUtil.LogWriter(tmpUrl, "2")
+            If NinsyouUtil.Ninsyou5(currentIndex) = False Then
+                Exit Sub
+            End If
+
+            Dim t1 As DateTime = DateTime.Now
+            Dim t1String As String = t1.ToString("yyyyMMddHHmmss")
+            Dim t2String As String = t1.ToString("yyyy/MM/dd HH:mm:ss")
+
+            If tmpUrl.Contains("www.google.co.jp/maps") Then
+                Dim line As String = CType(keywordList.Item(currentIndex), String)
+                Dim values As String() = line.Split(CType(",", Char))
+                ' Lines with fewer than three fields or an empty search word are skipped, and
+                ' no CSV row is written for them.
+                If values.Length < 3 Then
+                    GoTo L1
+                End If
+
+                targetKeyword = values(1).Trim
+
+                Dim keywordText As String = values(0).Trim
+                If String.IsNullOrEmpty(targetKeyword) Then
+                    GoTo L1
+                End If
+
+                ' The check word is everything after the second comma, so it may itself
+                ' contain commas. For example, "memo,ramen shibuya,Shop A, East Exit" gives
+                ' the check word "Shop A, East Exit".
+                Dim tmpIndex As Integer = line.IndexOf(",")
+                tmpIndex = line.IndexOf(",", tmpIndex + 1)
+                Dim searchBiko As String = line.Substring(tmpIndex + 1)
+
+                Me.Text = PRODUCT_NAME & " GoogleMap検索(" & targetKeyword & "/" & searchBiko & ") [" & (currentIndex + 1) & "/" & keywordList.Count & "]"
+
+                Dim inputSearch As mshtml.HTMLInputTextElement = CType(document.getElementById("q"), mshtml.HTMLInputTextElement)
+
+                ' An empty box means the page was freshly loaded for this line. Submit the
+                ' search and return; the results page comes back through DocumentCompleted and
+                ' Timer2 into this method.
+                If inputSearch.value = "" Then
+                    searchCount = 0
+                    inputSearch.value = targetKeyword
+                    inputSearch.form.submit()
+                    Exit Sub
+                Else
+
+                    Dim chkWord As String = "-"
+                    tmpELM = document.getElementsByTagName("div")
+
+                    For Each divCTRL As mshtml.HTMLDivElement In tmpELM
+                        Dim cclass As String = divCTRL.className
+                        Dim int As String = divCTRL.innerText
+
+                        If Not int Is Nothing AndAlso Not cclass Is Nothing AndAlso cclass = "name lname" Then
+                            ' searchCount is reset only when the search box is empty. After
+                            ' clicking 次へ the query stays in the box, so counting continues
+                            ' across pages. With 10 names per page, the third name on page 2
+                            ' gives rank 13.
+                            searchCount += 1
+
+                            If int.Trim.Equals(searchBiko) Then
+                                chkWord = searchCount
+                                Exit For
+                            End If
+                        End If
+                    Next
+
+                    ' If the name is not on this page and a 次へ link exists, click it and
+                    ' return; the next page's DocumentCompleted starts Timer2 again. If there
+                    ' is no such link, the row is recorded with "-".
+                    If chkWord = "-" Then
+                        tmpELM = document.getElementsByTagName("a")
+                        For Each aELM As mshtml.HTMLAnchorElement In tmpELM
+                            If Not aELM.innerText Is Nothing AndAlso aELM.innerText = "次へ" Then
+                                aELM.click()
+                                Exit Sub
+                            End If
+                        Next
+                    End If
+
+                    ' Commas in the check word become full-width commas so each CSV row keeps
+                    ' exactly five columns. Lines written here are stored in pastKeywordList
+                    ' until the next WriteUserInfo call.
+                    pastKeywordList.Add(keywordText & "," & targetKeyword & "," & searchBiko.Replace(",", "，") & "," & chkWord & "," & t2String)
+
+                End If
+            Else
+                Exit Sub
+            End If
+        Catch ue As UnauthorizedAccessException
+            ' Refresh the page and return; Finally still arms Timer1.
+            WebBrowser1.Refresh()
+            Exit Sub
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+            Exit Sub
+
+        Finally
+            ' This runs on every way out of the Try, including Exit Sub and GoTo L1. It keeps
+            ' the Timer1 timeout armed, so the current URL is reloaded if no new document
+            ' completes.
+            Timer1.Enabled = True
+        End Try
+L1:
+
+        currentIndex += 1
+
+        ' After the last line, stop both timers, write the remaining rows, then close the
+        ' form. Closing calls WriteUserInfo again, but the list is already empty by then.
+        If currentIndex >= keywordList.Count Then
+            Try
+                Timer1.Enabled = False
+                Timer2.Enabled = False
+                Application.DoEvents()
+
+                pastUrl = ""
+
+                WriteUserInfo()
+
+                Application.DoEvents()
+
+                ToolListUtil.WriteToolListFilePath(False)
+
+
+                Application.DoEvents()
+
+            Catch ex As Exception
+                DebugUtil.CatchException(ex, False)
+
+            Finally
+                If My.Settings.ShowProcessEndMessage Then
+                    MessageBox.Show("処理が終了しました。")
+                End If
+                currentIndex = 0
+                Me.Close()
+            End Try
+        Else
+            ' Each line starts from the blank search URL, so the box is empty and the submit
+            ' branch runs first.
+            DoUrl(readerUrl)
+        End If
+    End Sub
+
+    Public Function CaptureControl(ctrl As Control) As Bitmap
+        ' The caller owns the returned bitmap and must dispose it.
+        Dim bmp = New Bitmap(ctrl.Width, ctrl.Height)
+        Dim g = Graphics.FromImage(bmp)
+
+        'form自身の描画を取得
+        Dim dc As IntPtr = g.GetHdc()
+
+        'dcにformの描画させる
+        PrintWindow(ctrl.Handle, dc, 0)
+
+        'キャプチャした画像をbitmapに取り出す
+        g.ReleaseHdc(dc)
+
+        g.Dispose()
+        Return bmp
+    End Function
+
+
+    Private Sub DoUrl(strUrl As String)
+        ' An invalid URL string throws here; every caller catches the exception.
+        Dim url As Uri = New Uri(strUrl)
+
+        If Not WebBrowser1 Is Nothing AndAlso Not WebBrowser1.IsDisposed Then
+            WebBrowser1.Navigate(url)
+        End If
+    End Sub
+
+
+    Private Sub WebBrowser1_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs) Handles WebBrowser1.DocumentCompleted
+
+        WebUtil.SetUserAgent(My.Settings.IsChangeUA)
+
+        Try
+            Try
+                TextBox1.Text = WebBrowser1.Url.ToString
+            Catch ex As Exception
+            End Try
+            Application.DoEvents()
+
+            ' Restarting Timer1 makes the timeout count from the latest completed document.
+            ' Timer2 then gives the page time before it is parsed.
+            Timer1.Stop()
+            Timer1.Start()
+            Timer2.Enabled = True
+
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+
+        Finally
+        End Try
+    End Sub
+
+    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
+        Try
+            Form2.ShowDialog()
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+    Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
+        Try
+            Using helpForm As New FormHelp
+                helpForm.ShowDialog()
+            End Using
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+        Try
+            ' Button1 enabled means stopped; ticks that are still pending do nothing.
+            If Button1.Enabled = True Then Exit Sub
+
+            WebBrowser1.Stop()
+
+            Dim tmpUrl As String = WebBrowser1.Url.ToString
+
+            DoUrl(tmpUrl)
+
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+    Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
+        Try
+            If Button1.Enabled = True Then Exit Sub
+
+            ' Disabled before parsing so each completed document is parsed only once.
+            Timer2.Enabled = False
+
+            DoNext3()
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+    Private Sub Timer_AJAXReadSleep_Tick(sender As Object, e As EventArgs) Handles Timer_AJAXReadSleep.Tick
+        Try
+            If Button1.Enabled = True Then Exit Sub
+
+            Timer_AJAXReadSleep.Enabled = False
+
+            DoNext3()
+
+        Catch ex As Exception
+            DebugUtil.CatchException(ex, False)
+        End Try
+    End Sub
+
+
+End Class
