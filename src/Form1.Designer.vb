@@ -31,7 +31,7 @@ Partial Class Form1
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.Timer2 = New System.Windows.Forms.Timer(Me.components)
         Me.Timer_AJAXReadSleep = New System.Windows.Forms.Timer(Me.components)
-        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser()
+        Me.WebBrowser1 = New BrowserStandIn.WebBrowser()
         Me.Panel1.SuspendLayout()
         Me.Panel11.SuspendLayout()
         Me.SuspendLayout()
@@ -149,6 +149,6 @@ Partial Class Form1
     Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
     Friend WithEvents Timer_AJAXReadSleep As System.Windows.Forms.Timer
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents WebBrowser1 As BrowserStandIn.WebBrowser
 
 End Class
