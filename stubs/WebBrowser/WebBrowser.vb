@@ -21,6 +21,7 @@ Namespace BrowserStandIn
         Public ReadOnly Property Document As HtmlDocument
 
         ' Counts the loads; a page whose load is no longer the latest (or was stopped) is dropped.
+        ' A page arrives later, on the thread of the control, as Internet Explorer's does.
         Private loadNumber As Integer
 
         Public Sub New()
@@ -32,11 +33,10 @@ Namespace BrowserStandIn
         Public Sub Navigate(address As Uri)
             _Url = address
             Dim number = Interlocked.Increment(loadNumber)
-            Dim ui = SynchronizationContext.Current
             Dim agent = UserAgent
             ThreadPool.QueueUserWorkItem(Sub(state)
                                              Dim html = Fetch(address, agent)
-                                             ui.Post(Sub(s) Complete(number, address, html), Nothing)
+                                             BeginInvoke(New Action(Sub() Complete(number, address, html)))
                                          End Sub)
         End Sub
 
