@@ -36,7 +36,11 @@ Namespace BrowserStandIn
             Dim agent = UserAgent
             ThreadPool.QueueUserWorkItem(Sub(state)
                                              Dim html = Fetch(address, agent)
-                                             BeginInvoke(New Action(Sub() Complete(number, address, html)))
+                                             Try
+                                                 BeginInvoke(New Action(Sub() Complete(number, address, html)))
+                                             Catch ex As InvalidOperationException
+                                                 ' The window has closed meanwhile: the page is dropped.
+                                             End Try
                                          End Sub)
         End Sub
 
