@@ -44,7 +44,7 @@ Public Class ToolTests
     Private Shared Sub WhenDialogOpens(Of T As Form)(act As Action(Of T))
         Dim poll As New Windows.Forms.Timer With {.Interval = 50}
         AddHandler poll.Tick, Sub()
-                                  Dim dialog = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.Visible)
+                                  Dim dialog = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.Modal)
                                   If dialog Is Nothing Then Exit Sub
                                   poll.Dispose()
                                   act(dialog)
@@ -103,6 +103,16 @@ Public Class ToolTests
         Next
         Dim rows = {FOUND_ROW, "新宿,カフェ 新宿,ない店,-", "神田,そば 神田,更科そば 白樺， 神田本店,3"}
         Assert.Equal({HEADER}.Concat(rows).Concat(rows), ResultRows())
+    End Sub
+
+    <Fact>
+    Public Sub TheTrialEndsTheRunAtTheSixthLine()
+        File.Delete(ResultFile)
+        Dim tool = OpenTool(Enumerable.Repeat("新宿,カフェ 新宿,珈琲 月光", 6).ToArray)
+        WhenDialogOpens(Of Form)(Sub(message) Exit Sub)
+        tool.Button1.PerformClick()
+        Assert.True(WaitFor(Function() tool.IsDisposed))
+        Assert.Equal(1 + 5, ResultRows().Length)
     End Sub
 
     <Fact>
