@@ -21,7 +21,6 @@ Namespace BrowserStandIn
         Public ReadOnly Property Document As HtmlDocument
 
         ' Counts the loads; a page whose load is no longer the latest (or was stopped) is dropped.
-        ' A page arrives later, on the thread of the control, as Internet Explorer's does.
         Private loadNumber As Integer
 
         Public Sub New()
@@ -30,6 +29,7 @@ Namespace BrowserStandIn
             ScrollBars = ScrollBars.Vertical
         End Sub
 
+        ' The page arrives later, on the thread of the control, as Internet Explorer's does.
         Public Sub Navigate(address As Uri)
             _Url = address
             Dim number = Interlocked.Increment(loadNumber)
@@ -70,7 +70,8 @@ Namespace BrowserStandIn
             If number <> loadNumber OrElse IsDisposed Then Exit Sub
             Dim page As New mshtml.HTMLDocument(Me, address, html)
             _Document = New HtmlDocument(page)
-            Text = If(page.body Is Nothing, "", page.body.innerText)
+            Dim body = page.body
+            Text = If(body Is Nothing, "", body.innerText)
             RaiseEvent DocumentCompleted(Me, New WebBrowserDocumentCompletedEventArgs(address))
         End Sub
     End Class
