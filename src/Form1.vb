@@ -45,6 +45,8 @@ Public Class Form1
 
 
     Private Sub ReadUserInfo()
+        ' Rows still pending from a paused run are written before the list starts anew.
+        WriteUserInfo()
         pastKeywordList = New ArrayList
         FileUtil.ReadFile(keywordList, "KeywordList.txt")
     End Sub
