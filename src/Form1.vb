@@ -31,11 +31,11 @@ Public Class Form1
     Private Shared Function PrintWindow(hwnd As IntPtr, hDC As IntPtr, nFlags As Integer) As Boolean
     End Function
 
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         OnOff(True)
     End Sub
 
-    Private Sub Button2_Click_1(sender As Object, e As EventArgs) Handles Button2.Click
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         OnOff(False)
     End Sub
 
