@@ -186,10 +186,10 @@ Public Class Form1
         currentIndex = -1
         isStart = True
 
-        DoNext2()
+        StartFirstKeyword()
     End Sub
 
-    Private Sub DoNext2()
+    Private Sub StartFirstKeyword()
         Try
             ' Stops the loop from restarting after OFF.
             If Button1.Enabled = True Then Exit Sub
@@ -208,7 +208,7 @@ Public Class Form1
         End Try
     End Sub
 
-    Private Sub DoNext3()
+    Private Sub ProcessPage()
         Dim document As mshtml.HTMLDocument = Nothing
         Dim currentForm As mshtml.HTMLFormElement = Nothing
         Dim tmpELM As mshtml.IHTMLElementCollection = Nothing
@@ -256,14 +256,14 @@ Public Class Form1
                 ' Lines with fewer than three fields or an empty search word are skipped, and
                 ' no CSV row is written for them.
                 If values.Length < 3 Then
-                    GoTo L1
+                    GoTo NextKeyword
                 End If
 
                 targetKeyword = values(1).Trim
 
                 Dim keywordText As String = values(0).Trim
                 If String.IsNullOrEmpty(targetKeyword) Then
-                    GoTo L1
+                    GoTo NextKeyword
                 End If
 
                 ' The check word is everything after the second comma, so it may itself
@@ -339,12 +339,12 @@ Public Class Form1
             Exit Sub
 
         Finally
-            ' This runs on every way out of the Try, including Exit Sub and GoTo L1. It keeps
+            ' This runs on every way out of the Try, including Exit Sub and GoTo NextKeyword. It keeps
             ' the Timer1 timeout armed, so the current URL is reloaded if no new document
             ' completes.
             Timer1.Enabled = True
         End Try
-L1:
+NextKeyword:
 
         currentIndex += 1
 
@@ -478,7 +478,7 @@ L1:
             ' Disabled before parsing so each completed document is parsed only once.
             Timer2.Enabled = False
 
-            DoNext3()
+            ProcessPage()
         Catch ex As Exception
             DebugUtil.CatchException(ex, False)
         End Try
@@ -490,7 +490,7 @@ L1:
 
             Timer_AJAXReadSleep.Enabled = False
 
-            DoNext3()
+            ProcessPage()
 
         Catch ex As Exception
             DebugUtil.CatchException(ex, False)
