@@ -17,7 +17,7 @@ Public Class Form1
     Private maxCount As Int64 = 0
     Private currentIndex As Long = -1
     Private keywordList As ArrayList
-    Private pastKeywordList As New ArrayList
+    Private resultLines As New ArrayList
     Private readerUrl As String = ""
     Private isStart As Boolean = True
 
@@ -44,14 +44,14 @@ Public Class Form1
     End Sub
 
 
-    Private Sub ReadUserInfo()
+    Private Sub ReadKeywordList()
         ' Rows still pending from a paused run are written before the list starts anew.
-        WriteUserInfo()
-        pastKeywordList = New ArrayList
+        WriteResults()
+        resultLines = New ArrayList
         FileUtil.ReadFile(keywordList, "KeywordList.txt")
     End Sub
 
-    Private Sub WriteUserInfo(Optional isWriteUserList As Boolean = False)
+    Private Sub WriteResults(Optional isWriteUserList As Boolean = False)
 
         Try
             Dim tmpFilePath As String = ""
@@ -59,8 +59,8 @@ Public Class Form1
             Dim line2 As String = ""
 
             'CSV出力
-            If Not pastKeywordList Is Nothing AndAlso pastKeywordList.Count > 0 Then
-                For Each line In pastKeywordList
+            If Not resultLines Is Nothing AndAlso resultLines.Count > 0 Then
+                For Each line In resultLines
                     line2 = CType(line, String)
                     writeText += line2 + vbCrLf
                 Next
@@ -87,7 +87,7 @@ Public Class Form1
             End If
             ' Clear only after a successful write. If the write throws, the rows stay and are
             ' retried on the next call.
-            pastKeywordList.Clear()
+            resultLines.Clear()
 
         Catch ex As Exception
             DebugUtil.CatchException(ex, False)
@@ -127,7 +127,7 @@ Public Class Form1
             'WebBrowserのバージョン指定
             SystemUtil.SetReg(11000)
 
-            ReadUserInfo()
+            ReadKeywordList()
 
             If MainUtil.IsAutoKidou = True Then
                 OnOff(True)
@@ -145,7 +145,7 @@ Public Class Form1
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         Try
-            WriteUserInfo()
+            WriteResults()
 
             My.Settings.Save()
         Catch ex As Exception
@@ -181,7 +181,7 @@ Public Class Form1
         Timer_AJAXReadSleep.Enabled = False
 
 
-        ReadUserInfo()
+        ReadKeywordList()
 
         currentIndex = -1
         isStart = True
@@ -237,7 +237,7 @@ Public Class Form1
 
             ' Pending rows are written to disk on each pass, so results already found survive
             ' an abort.
-            WriteUserInfo()
+            WriteResults()
 
             Application.DoEvents()
 
@@ -322,9 +322,9 @@ Public Class Form1
                     End If
 
                     ' Commas in the check word become full-width commas so each CSV row keeps
-                    ' exactly five columns. Lines written here are stored in pastKeywordList
-                    ' until the next WriteUserInfo call.
-                    pastKeywordList.Add(keywordText & "," & targetKeyword & "," & searchBiko.Replace(",", "，") & "," & chkWord & "," & t2String)
+                    ' exactly five columns. Lines written here are stored in resultLines
+                    ' until the next WriteResults call.
+                    resultLines.Add(keywordText & "," & targetKeyword & "," & searchBiko.Replace(",", "，") & "," & chkWord & "," & t2String)
 
                 End If
             Else
@@ -349,7 +349,7 @@ NextKeyword:
         currentIndex += 1
 
         ' After the last line, stop both timers, write the remaining rows, then close the
-        ' form. Closing calls WriteUserInfo again, but the list is already empty by then.
+        ' form. Closing calls WriteResults again, but the list is already empty by then.
         If currentIndex >= keywordList.Count Then
             Try
                 Timer1.Enabled = False
@@ -358,7 +358,7 @@ NextKeyword:
 
                 pastUrl = ""
 
-                WriteUserInfo()
+                WriteResults()
 
                 Application.DoEvents()
 
