@@ -261,7 +261,7 @@ Public Class Form1
 
                 targetKeyword = values(1).Trim
 
-                Dim keywordText As String = values(0).Trim
+                Dim memo As String = values(0).Trim
                 If String.IsNullOrEmpty(targetKeyword) Then
                     GoTo NextKeyword
                 End If
@@ -271,9 +271,9 @@ Public Class Form1
                 ' the check word "Shop A, East Exit".
                 Dim tmpIndex As Integer = line.IndexOf(",")
                 tmpIndex = line.IndexOf(",", tmpIndex + 1)
-                Dim searchBiko As String = line.Substring(tmpIndex + 1)
+                Dim checkWord As String = line.Substring(tmpIndex + 1)
 
-                Me.Text = PRODUCT_NAME & " GoogleMap検索(" & targetKeyword & "/" & searchBiko & ") [" & (currentIndex + 1) & "/" & keywordList.Count & "]"
+                Me.Text = PRODUCT_NAME & " GoogleMap検索(" & targetKeyword & "/" & checkWord & ") [" & (currentIndex + 1) & "/" & keywordList.Count & "]"
 
                 Dim inputSearch As mshtml.HTMLInputTextElement = CType(document.getElementById("q"), mshtml.HTMLInputTextElement)
 
@@ -287,22 +287,22 @@ Public Class Form1
                     Exit Sub
                 Else
 
-                    Dim chkWord As String = "-"
+                    Dim rank As String = "-"
                     tmpELM = document.getElementsByTagName("div")
 
                     For Each divCTRL As mshtml.HTMLDivElement In tmpELM
-                        Dim cclass As String = divCTRL.className
-                        Dim int As String = divCTRL.innerText
+                        Dim className As String = divCTRL.className
+                        Dim nameText As String = divCTRL.innerText
 
-                        If Not int Is Nothing AndAlso Not cclass Is Nothing AndAlso cclass = "name lname" Then
+                        If Not nameText Is Nothing AndAlso Not className Is Nothing AndAlso className = "name lname" Then
                             ' searchCount is reset only when the search box is empty. After
                             ' clicking 次へ the query stays in the box, so counting continues
                             ' across pages. With 10 names per page, the third name on page 2
                             ' gives rank 13.
                             searchCount += 1
 
-                            If int.Trim.Equals(searchBiko) Then
-                                chkWord = searchCount
+                            If nameText.Trim.Equals(checkWord) Then
+                                rank = searchCount
                                 Exit For
                             End If
                         End If
@@ -311,7 +311,7 @@ Public Class Form1
                     ' If the name is not on this page and a 次へ link exists, click it and
                     ' return; the next page's DocumentCompleted starts Timer2 again. If there
                     ' is no such link, the row is recorded with "-".
-                    If chkWord = "-" Then
+                    If rank = "-" Then
                         tmpELM = document.getElementsByTagName("a")
                         For Each aELM As mshtml.HTMLAnchorElement In tmpELM
                             If Not aELM.innerText Is Nothing AndAlso aELM.innerText = "次へ" Then
@@ -324,7 +324,7 @@ Public Class Form1
                     ' Commas in the check word become full-width commas so each CSV row keeps
                     ' exactly five columns. Lines written here are stored in resultLines
                     ' until the next WriteResults call.
-                    resultLines.Add(keywordText & "," & targetKeyword & "," & searchBiko.Replace(",", "，") & "," & chkWord & "," & t2String)
+                    resultLines.Add(memo & "," & targetKeyword & "," & checkWord.Replace(",", "，") & "," & rank & "," & t2String)
 
                 End If
             Else
