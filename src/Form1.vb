@@ -56,13 +56,11 @@ Public Class Form1
         Try
             Dim tmpFilePath As String = ""
             Dim writeText As String = ""
-            Dim line2 As String = ""
 
             'CSV出力
             If Not resultLines Is Nothing AndAlso resultLines.Count > 0 Then
-                For Each line In resultLines
-                    line2 = CType(line, String)
-                    writeText += line2 + vbCrLf
+                For Each line As String In resultLines
+                    writeText += line + vbCrLf
                 Next
                 ' The trim drops the final line break. Because of that, an append must start
                 ' with vbCrLf to begin a new line.
@@ -72,8 +70,6 @@ Public Class Form1
                 ' header.
                 Exit Sub
             End If
-            tmpFilePath = ""
-
             tmpFilePath = Application.StartupPath + "\result.csv"
 
             If System.IO.File.Exists(tmpFilePath) = False Then
@@ -210,7 +206,6 @@ Public Class Form1
 
     Private Sub ProcessPage()
         Dim document As mshtml.HTMLDocument = Nothing
-        Dim currentForm As mshtml.HTMLFormElement = Nothing
         Dim tmpELM As mshtml.IHTMLElementCollection = Nothing
         Dim find_MESSAGE As String = "このページは表示できません"
 
@@ -246,13 +241,11 @@ Public Class Form1
                 Exit Sub
             End If
 
-            Dim t1 As DateTime = DateTime.Now
-            Dim t1String As String = t1.ToString("yyyyMMddHHmmss")
-            Dim t2String As String = t1.ToString("yyyy/MM/dd HH:mm:ss")
+            Dim foundTime As String = DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss")
 
             If tmpUrl.Contains("www.google.co.jp/maps") Then
                 Dim line As String = CType(keywordList.Item(currentIndex), String)
-                Dim values As String() = line.Split(CType(",", Char))
+                Dim values As String() = line.Split(","c)
                 ' Lines with fewer than three fields or an empty search word are skipped, and
                 ' no CSV row is written for them.
                 If values.Length < 3 Then
@@ -324,7 +317,7 @@ Public Class Form1
                     ' Commas in the check word become full-width commas so each CSV row keeps
                     ' exactly five columns. Lines written here are stored in resultLines
                     ' until the next WriteResults call.
-                    resultLines.Add(memo & "," & targetKeyword & "," & checkWord.Replace(",", "，") & "," & rank & "," & t2String)
+                    resultLines.Add(memo & "," & targetKeyword & "," & checkWord.Replace(",", "，") & "," & rank & "," & foundTime)
 
                 End If
             Else
